@@ -61,4 +61,87 @@ Public Class ReportTests
         Assert.Contains("#SetValue,3,2,""C2-ベータ商事""", result.Output)
     End Sub
 
+    <Fact>
+    Public Sub Period_TwelveMonthsFromTheStartMonthInFiscalOrder()
+        Load("INSERT INTO M_CUSTOMER VALUES ('C1', 'Alpha', '1');
+              INSERT INTO M_DERIVERY VALUES ('C1', 'D1', '本店');
+              INSERT INTO M_PRODUCT VALUES ('P1', '白菜');
+              INSERT INTO T_SALE VALUES ('2022-12-31', 'C1', 'D1', 'P1', 100, 1, 100, 0), ('2023-01-01', 'C1', 'D1', 'P1', 1, 1, 1, 0),
+                                        ('2023-12-31', 'C1', 'D1', 'P1', 2, 1, 2, 0), ('2024-01-01', 'C1', 'D1', 'P1', 7, 1, 7, 0),
+                                        ('2024-03-31', 'C1', 'D1', 'P1', 3, 1, 3, 0), ('2024-04-01', 'C1', 'D1', 'P1', 9, 1, 9, 0);")
+
+        Dim strJan As String = Run("0,2023,1,,,,,,,,").Pages(0)
+        Assert.Contains("( 2023年 1月 ～ 2023年 12月 )", strJan)
+        Assert.Contains("""月""," & String.Join(",", Months(1)) & ",""月次合計""", strJan)
+        Assert.Contains("""数量""," & Cells(1, "", "", "", "", "", "", "", "", "", "", 2) & ",", strJan)
+
+        Dim strApr As String = Run("0,2023,4,,,,,,,,").Pages(0)
+        Assert.Contains("( 2023年 4月 ～ 2024年 03月 )", strApr)
+        Assert.Contains("""月""," & String.Join(",", Months(4)) & ",""月次合計""", strApr)
+        Assert.Contains("""数量""," & Cells("", "", "", "", "", "", "", "", 2, 7, "", 3) & ",", strApr)
+    End Sub
+
+    <Fact>
+    Public Sub BlankFields_StartTakesTheEndAndNoPeriodIsAnError()
+        Load(TwoCustomers)
+        Assert.Equal(Run("0,2023,4,,,,,,,,").Report, Run("0,,,2023,4,,,,,,").Report)
+
+        Dim result As KspRun = Run("0,,,,,,,,,,", "NSPR5071(lselectRecords)")
+        Assert.Null(result.Report)
+    End Sub
+
+    <Fact>
+    Public Sub Selection_CustomerDeliveryAndGradeLeaveTheOthersOut()
+        Load(TwoCustomers & "INSERT INTO M_CUSTOMER VALUES ('C3', 'Gamma', '2');
+                             INSERT INTO M_DERIVERY VALUES ('C3', 'D1', '工場');
+                             INSERT INTO T_SALE VALUES ('2023-06-01', 'C3', 'D1', 'P1', 8, 100, 800, 80);")
+
+        Dim strCustomer As String = String.Join("", Run("0,2023,4,,,C2,C3,,,,").Pages)
+        Assert.DoesNotContain("Alpha", strCustomer)
+        Assert.Contains("C2-ベータ商事", strCustomer)
+        Assert.Contains("C3-Gamma", strCustomer)
+
+        Dim pages() As String = Run("0,2023,4,,,C1,C1,D2,D2,,").Pages
+        Assert.Equal(2, pages.Length)
+        Assert.DoesNotContain("本店", String.Join("", pages))
+        Assert.Contains("""金額""," & Cells("", 1000) & ",=SUM(RC[-12]:RC[-1]", pages(0))
+        Assert.Contains("""金額""," & Cells("", 1000) & ",=SUM(RC[-12]:RC[-1]", pages(1))
+
+        pages = Run("0,2023,4,,,,,,,2,").Pages
+        Assert.Equal(3, pages.Length)
+        Assert.Contains("#PageName,""月別製品売上高_B_得意先計""", pages(0))
+        Assert.DoesNotContain("Alpha", String.Join("", pages))
+        Assert.Contains("""金額""," & Cells(300, "", 800) & ",=SUM(RC[-12]:RC[-1]", pages(0))
+    End Sub
+
+    <Fact>
+    Public Sub Lists_HoldTwentyFiveNamesPaddedToFortyShiftJisBytes()
+        Dim strLong As String = StrDup(21, "長")
+        Load("INSERT INTO M_CUSTOMER SELECT 'K' || lpad(n::text, 2, '0'), CASE WHEN n = 1 THEN '" & strLong & "' ELSE '得意先' || lpad(n::text, 2, '0') END, '1'
+                FROM generate_series(1, 26) n;
+              INSERT INTO M_DERIVERY SELECT CD_CUSTOMER, 'D1', '本店' FROM M_CUSTOMER;
+              INSERT INTO M_PRODUCT VALUES ('P1', '白菜');
+              INSERT INTO T_SALE SELECT '2023-04-10', CD_CUSTOMER, 'D1', 'P1', 2, 10, 20, 2 FROM M_CUSTOMER;")
+        Dim lines() As String = Run("0,2023,4,,,,,,,,").Pages(0).Split(vbLf)
+
+        Assert.Equal(48, lines.Where(Function(s) s.StartsWith("得意先")).Count())
+        Assert.Equal(0, lines.Where(Function(s) s.StartsWith("得意先26")).Count())
+        Assert.Contains(strLong & "," & Cells(2), lines)
+        Assert.Contains(strLong & "," & Cells(20), lines)
+        Assert.Equal(2, lines.Where(Function(s) s.StartsWith("得意先02" & Space(32) & ",")).Count())
+    End Sub
+
+    <Fact>
+    Public Sub Balance_FirstCellAddsTheCarriedInRowsAsTheCodeComputesIt()
+        Load("INSERT INTO M_CUSTOMER VALUES ('C1', 'Alpha', '1');
+              INSERT INTO M_DERIVERY VALUES ('C1', 'D1', '本店');
+              INSERT INTO M_PRODUCT VALUES ('P1', '白菜');
+              INSERT INTO T_SALE VALUES ('2023-04-10', 'C1', 'D1', 'P1', 1000, 100, 100000, 10000), ('2023-03-31', 'C1', 'D1', 'P1', 20000, 100, 2000000, 200000);
+              INSERT INTO T_DEPOSIT VALUES ('2023-04-30', 'C1', 50000, 0), ('2023-03-01', 'C1', 300000, 500);")
+        Dim strAll As String = Run("0,2023,4,,,,,,,,").Pages(0)
+
+        'month 4: 100000 + 10000 + 0 - 50000; carried in: (2000000 + 200000 + 500 - 300000) / 1000
+        Assert.Contains("""差引残高""," & Math.Truncate(60000 + 1900500 / 1000) & ",=R[-6]C", strAll)
+    End Sub
+
 End Class
