@@ -46,7 +46,7 @@ Public Class z0database
                 Using reader As Npgsql.NpgsqlDataReader = cmd.ExecuteReader()
                     tbl.Load(reader)
                 End Using
-                rs.Rows = tbl
+                rs.Table = tbl
                 rs.Position = 0
             End Using
             Return True
@@ -57,7 +57,7 @@ Public Class z0database
     End Function
 
     Public Function isEOF(ByVal rs As z0dbResultset) As Boolean
-        Return rs.Rows Is Nothing OrElse rs.Position >= rs.Rows.Rows.Count
+        Return rs.Table Is Nothing OrElse rs.Position >= rs.Table.Rows.Count
     End Function
 
     Public Sub moveNext(ByVal rs As z0dbResultset)
@@ -69,11 +69,11 @@ Public Class z0database
         If (isEOF(rs)) Then
             Return ""
         End If
-        Return Convert.ToString(rs.Rows.Rows(rs.Position)(vPstrColumn), Globalization.CultureInfo.InvariantCulture)
+        Return Convert.ToString(rs.Table.Rows(rs.Position)(vPstrColumn), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Sub closeResultset(ByVal rs As z0dbResultset)
-        rs.Rows = Nothing
+        rs.Table = Nothing
     End Sub
 
 End Class

@@ -4,7 +4,7 @@
 '-----------------------------------------------------------------------------
 Public Class z0dbResultset
 
-    Friend Rows As DataTable            '読込済みの行（クローズ時は Nothing）
+    Friend Table As DataTable           '読込済みの行（クローズ時は Nothing）
     Friend Position As Integer          'カレント行
 
 End Class

@@ -6,7 +6,6 @@ Public Class z0repInfo
 
     Friend DefFile As String            'レイアウト定義 layout/<layout>.ini
     Friend DatFile As String            '帳票データ <ReportDir>/<layout>.dat
-    Friend PrnFile As String            '印刷ファイル <ReportDir>/<layout>.prn
     Friend Writer As StreamWriter       'openDat 中の帳票データ
 
 End Class

@@ -23,7 +23,6 @@ Public Class z0report
         End If
         rPudtInfo.DefFile = strDef
         rPudtInfo.DatFile = Path.Combine(strDir, vPstrLayout & ".dat")
-        rPudtInfo.PrnFile = Path.Combine(strDir, vPstrLayout & ".prn")
         File.WriteAllText(rPudtInfo.DatFile, "")
         Return True
     End Function
@@ -126,7 +125,7 @@ Public Class z0report
 
     '印刷（Excel の代わり：印刷ファイルへ書き出す）
     Public Function doPrint(ByRef rPudtInfo As z0repInfo) As Boolean
-        File.Copy(rPudtInfo.DatFile, rPudtInfo.PrnFile, True)
+        File.Copy(rPudtInfo.DatFile, Path.ChangeExtension(rPudtInfo.DatFile, ".prn"), True)
         Return True
     End Function
 
