@@ -66,12 +66,13 @@ Friend Module Ksp
     'runs KSP.exe with its one argument; a box titled strBox must appear, and is answered with Return
     Friend Function Run(ByVal strArgs As String, Optional ByVal strBox As String = Nothing, Optional ByVal strExeDir As String = Nothing) As KspRun
         Dim result As New KspRun With {.Dir = Directory.CreateTempSubdirectory("ksp-run").FullName}
-        Dim psi As New ProcessStartInfo("mono") With {.WorkingDirectory = result.Dir, .RedirectStandardOutput = True}
+        Dim psi As New ProcessStartInfo("mono") With {.WorkingDirectory = result.Dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.ArgumentList.Add(Path.Combine(If(strExeDir, BuildDir), "KSP.exe"))
         psi.ArgumentList.Add(strArgs)
         Using p As Process = Process.Start(psi)
             Try
                 Dim tskOut As Task(Of String) = p.StandardOutput.ReadToEndAsync()
+                Dim tskErr As Task(Of String) = p.StandardError.ReadToEndAsync()
                 If (strBox IsNot Nothing) Then
                     Dim strWindow As String = ""
                     Dim sw As Stopwatch = Stopwatch.StartNew()
@@ -79,7 +80,7 @@ Friend Module Ksp
                         Threading.Thread.Sleep(300)
                         strWindow = WindowOf(strBox)
                     Loop
-                    Assert.True(strWindow <> "", "no box titled " & strBox)
+                    Assert.True(strWindow <> "", "no box titled " & strBox & If(p.HasExited, ": " & tskErr.Result, ""))
                     Exec("xdotool", "key", "--window", strWindow, "Return")
                 End If
                 Assert.True(p.WaitForExit(60000), "KSP.exe did not end")
