@@ -23,6 +23,12 @@ End Class
 Friend Module Ksp
     Friend ReadOnly BuildDir As String = FindBuildDir()
 
+    'customer C1 (grade 1) with delivery D1 and product P1, for the rows a test adds
+    Friend Const OneCustomer As String =
+        "INSERT INTO M_CUSTOMER VALUES ('C1', 'Alpha', '1');
+         INSERT INTO M_DERIVERY VALUES ('C1', 'D1', '本店');
+         INSERT INTO M_PRODUCT VALUES ('P1', '白菜');"
+
     Private Function FindBuildDir() As String
         Dim strDir As String = AppContext.BaseDirectory
         Do Until File.Exists(Path.Combine(strDir, "src", "KSP.vbproj"))

@@ -3,9 +3,7 @@ Public Class MessageBoxTests
 
     <Fact>
     Public Sub EmptySelection_ShowsTheWarningAndWritesNoReport()
-        Load("INSERT INTO M_CUSTOMER VALUES ('C1', 'Alpha', '1');
-              INSERT INTO M_DERIVERY VALUES ('C1', 'D1', '本店');
-              INSERT INTO M_PRODUCT VALUES ('P1', '白菜');
+        Load(OneCustomer & "
               INSERT INTO T_SALE VALUES ('2023-04-10', 'C1', 'D1', 'P1', 1, 1, 1, 0);")
         Dim result As KspRun = Run("0,2023,4,,,X1,X9,,,,", "KSP")
 

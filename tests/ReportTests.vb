@@ -63,9 +63,7 @@ Public Class ReportTests
 
     <Fact>
     Public Sub Period_TwelveMonthsFromTheStartMonthInFiscalOrder()
-        Load("INSERT INTO M_CUSTOMER VALUES ('C1', 'Alpha', '1');
-              INSERT INTO M_DERIVERY VALUES ('C1', 'D1', '本店');
-              INSERT INTO M_PRODUCT VALUES ('P1', '白菜');
+        Load(OneCustomer & "
               INSERT INTO T_SALE VALUES ('2022-12-31', 'C1', 'D1', 'P1', 100, 1, 100, 0), ('2023-01-01', 'C1', 'D1', 'P1', 1, 1, 1, 0),
                                         ('2023-12-31', 'C1', 'D1', 'P1', 2, 1, 2, 0), ('2024-01-01', 'C1', 'D1', 'P1', 7, 1, 7, 0),
                                         ('2024-03-31', 'C1', 'D1', 'P1', 3, 1, 3, 0), ('2024-04-01', 'C1', 'D1', 'P1', 9, 1, 9, 0);")
@@ -133,9 +131,7 @@ Public Class ReportTests
 
     <Fact>
     Public Sub Balance_FirstCellAddsTheCarriedInRowsAsTheCodeComputesIt()
-        Load("INSERT INTO M_CUSTOMER VALUES ('C1', 'Alpha', '1');
-              INSERT INTO M_DERIVERY VALUES ('C1', 'D1', '本店');
-              INSERT INTO M_PRODUCT VALUES ('P1', '白菜');
+        Load(OneCustomer & "
               INSERT INTO T_SALE VALUES ('2023-04-10', 'C1', 'D1', 'P1', 1000, 100, 100000, 10000), ('2023-03-31', 'C1', 'D1', 'P1', 20000, 100, 2000000, 200000);
               INSERT INTO T_DEPOSIT VALUES ('2023-04-30', 'C1', 50000, 0), ('2023-03-01', 'C1', 300000, 500);")
         Dim strAll As String = Run("0,2023,4,,,,,,,,").Pages(0)
