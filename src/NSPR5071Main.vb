@@ -366,8 +366,9 @@ ERR_BRANCH:
                 GoTo SELECT_END
             End If
         ElseIf index = 4 Then
-            ' Indexes 4, 5, 7 and 9 take CD_CUSTOMER from the current row of MclsRs3, so the
-            ' result depends on where that resultset is positioned at the time of the call.
+            ' Indexes 4, 5, 7 and 9 take CD_CUSTOMER from the current row of MclsRs3 (index 10
+            ' from MclsRs2's), so the result depends on where that resultset is positioned at the
+            ' time of the call.
             strParameters = MclsStr.addParam(strParameters, MclsDb.getStringValue(MclsRs3, "CD_CUSTOMER"))
             If (MclsDb.openResultsetFile(MclsRs4, MC_PID, "lselectRecords_TotalDerivery", strParameters) = False) Then
                 lsetError(MclsDb.getLastError, "lselectRecords_TotalDerivery")
@@ -388,8 +389,8 @@ ERR_BRANCH:
                 lsetError(MclsDb.getLastError, "lselectRecords_derivery_product_data")
                 GoTo SELECT_END
             End If
-        ElseIf index = 7 Then
-            strParameters = MclsStr.addParam(strParameters, MclsDb.getStringValue(MclsRs3, "CD_CUSTOMER"))
+        ElseIf index = 7 Or index = 10 Then
+            strParameters = MclsStr.addParam(strParameters, MclsDb.getStringValue(If(index = 7, MclsRs3, MclsRs2), "CD_CUSTOMER"))
             If (MclsDb.openResultsetFile(MclsRs7, MC_PID, "lselectRecords_zenzan", strParameters) = False) Then
                 lsetError(MclsDb.getLastError, "lselectRecords_zenzan")
                 GoTo SELECT_END
@@ -408,7 +409,7 @@ ERR_BRANCH:
             End If
         End If
 
-        ' Also reached when index is outside 1 to 9, in which case no query is opened.
+        ' Also reached when index is outside 1 to 10, in which case no query is opened.
         lselectRecords = True
 
         '-----------------------------------------------------------------------------
@@ -775,7 +776,7 @@ RPT_DAT_BRANCH:
         kinTotal = 0
 
         '累計計
-        If (lselectRecords(rPudtInf, 7) = False) Then
+        If (lselectRecords(rPudtInf, 10) = False) Then
             GoTo RPT_DAT_BRANCH
         End If
         Do Until (MclsDb.isEOF(MclsRs7) = True)
@@ -1662,8 +1663,8 @@ SELECT_BRANCH:
         If (lselectRecords(rPudtInf, 7) = False) Then
             GoTo RPT_DAT_BRANCH
         End If
-        ' MclsRs4 stays open until the end of this function, and is closed only on the success
-        ' path.
+        ' MclsRs7 and MclsRs4 are closed on the success path, and again at RPT_DAT_BRANCH for the
+        ' failure exits.
         If (lselectRecords(rPudtInf, 4) = False) Then
             GoTo RPT_DAT_BRANCH
         End If
@@ -1865,6 +1866,8 @@ SELECT_BRANCH:
         ' 終了
         '-----------------------------------------------------------------------------
 RPT_DAT_BRANCH:
+        MclsDb.closeResultset(MclsRs7)
+        MclsDb.closeResultset(MclsRs4)
 
 
     End Function
@@ -2170,9 +2173,9 @@ PRINT_LOOP:
         ' page row.
         MclsDb.moveNext(MclsRs1)
 
-        ' Mod binds before +, so this tests lngRecCnt + (lngMeiStartRow Mod 144). Or evaluates
-        ' both sides.
-        If (intLoopCnt <= 2 Or (rPudtInf.lngRecCnt + rPudtInf.lngMeiStartRow Mod 144) <> 0) Then
+        ' The sum's Mod 144 is zero when the rows end on a 144-row boundary. Or evaluates both
+        ' sides.
+        If (intLoopCnt <= 2 Or ((rPudtInf.lngRecCnt + rPudtInf.lngMeiStartRow) Mod 144) <> 0) Then
             If (MclsRpt.putCmdFormatSpecialRow(rPudtInf.udtRpt, rPudtInf.lngMei2StartRow + 1 + (intLoopCnt * 10), rPudtInf.lngMei2StartRow + 14 + intLoopCnt * 10, 100, 114) = False) Then
                 GoTo PRINT_BRANCH
             End If
@@ -2304,12 +2307,13 @@ KOBETU_LOOP:
                 intLoopCnt = intLoopCnt + 1
                 MclsDb.moveNext(MclsRs1)
             Loop
+            MclsDb.closeResultset(MclsRs1)
             ' count holds the number of deliveries processed for this customer.
             count = count + 1
 
             MclsDb.moveNext(MclsRs5)
         Loop
-        If (count = 1 Or (rPudtInf.lngRecCnt + rPudtInf.lngMeiStartRow Mod 144) <> 0) Then
+        If (count = 1 Or ((rPudtInf.lngRecCnt + rPudtInf.lngMeiStartRow) Mod 144) <> 0) Then
             If (MclsRpt.putCmdFormatSpecialRow(rPudtInf.udtRpt, rPudtInf.lngMei2StartRow + 1 + (intLoopCnt * 7), rPudtInf.lngMei2StartRow + 14 + intLoopCnt * 7, rPudtInf.lngMei2StartRow + 25, rPudtInf.lngMei2StartRow + 40) = False) Then
                 GoTo PRINT_BRANCH
             End If
@@ -2327,6 +2331,7 @@ PRINT_END2:
         If (MclsDb.isEOF(MclsRs3) = False) Then
             GoTo KOBETU_LOOP
         End If
+        MclsDb.closeResultset(MclsRs3)
 
         '出力モードによる分岐
         Select Case rPudtInf.strPrintMode
@@ -2350,8 +2355,13 @@ PRINT_END3:
         lprintReport = True
         Exit Function
 
-' Failure exits return False, leaving lngRet at -1.
+' Failure exits return False, leaving lngRet at -1, after closing the resultsets and the report.
 PRINT_BRANCH:
+        MclsDb.closeResultset(MclsRs1)
+        MclsDb.closeResultset(MclsRs2)
+        MclsDb.closeResultset(MclsRs3)
+        MclsDb.closeResultset(MclsRs5)
+        Call lrptTerm(rPudtInf)
         Exit Function
     End Function
 

@@ -130,14 +130,19 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub Balance_FirstCellAddsTheCarriedInRowsAsTheCodeComputesIt()
+    Public Sub Balance_FirstCellAddsEachCustomersCarriedInRowsAsTheCodeComputesIt()
         Load(OneCustomer & "
-              INSERT INTO T_SALE VALUES ('2023-04-10', 'C1', 'D1', 'P1', 1000, 100, 100000, 10000), ('2023-03-31', 'C1', 'D1', 'P1', 20000, 100, 2000000, 200000);
+              INSERT INTO M_CUSTOMER VALUES ('C2', 'Beta', '1');
+              INSERT INTO M_DERIVERY VALUES ('C2', 'D1', '支店');
+              INSERT INTO T_SALE VALUES ('2023-04-10', 'C1', 'D1', 'P1', 1000, 100, 100000, 10000), ('2023-03-31', 'C1', 'D1', 'P1', 20000, 100, 2000000, 200000),
+                                        ('2023-04-10', 'C2', 'D1', 'P1', 10, 100, 1000, 100), ('2023-03-31', 'C2', 'D1', 'P1', 30000, 100, 3000000, 300000);
               INSERT INTO T_DEPOSIT VALUES ('2023-04-30', 'C1', 50000, 0), ('2023-03-01', 'C1', 300000, 500);")
         Dim strAll As String = Run("0,2023,4,,,,,,,,").Pages(0)
 
-        'month 4: 100000 + 10000 + 0 - 50000; carried in: (2000000 + 200000 + 500 - 300000) / 1000
-        Assert.Contains("""差引残高""," & Math.Truncate(60000 + 1900500 / 1000) & ",=R[-6]C", strAll)
+        'C1, month 4: 100000 + 10000 + 0 - 50000; carried in: (2000000 + 200000 + 500 - 300000) / 1000
+        'C2, month 4: 1000 + 100; carried in: (3000000 + 300000) / 1000; the totals block first: both
+        Assert.Equal({Math.Truncate(61100 + 5200500 / 1000), Math.Truncate(60000 + 1900500 / 1000), Math.Truncate(1100 + 3300000 / 1000)},
+                     strAll.Split(vbLf).Where(Function(s) s.StartsWith("""差引残高""")).Select(Function(s) CDbl(s.Split(","c)(1))))
     End Sub
 
 End Class
