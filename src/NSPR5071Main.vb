@@ -687,7 +687,7 @@ RPT_INIT_END:
 
         '差引残高（当月、当月累計）
         ZenzanKinTotal = kinGaku + taxGaku + tyoseiGaku - nyukinGaku
-        ZenzanTaxTotal = CDbl(kinTotal) + CDbl(taxTotal) + CDbl(chouseiTotal) - CDbl(nyukinTotal)
+        ZenzanTaxTotal = kinTotal + taxTotal + chouseiTotal - nyukinTotal
 
         strCsv(10) = MclsStr.getCsvString("差引残高", "")
 
@@ -696,7 +696,7 @@ RPT_INIT_END:
         ' Truncate then drops the fraction toward zero. For example, sales 100000, tax 10000,
         ' adjustment 0, deposit 50000 and a prior-period total of 2500500 give 60000 + 2500.5,
         ' which is written as 62500.
-        MclsStr.addCsv(strCsv(10), MclsStr.getCsvNumber(Truncate(CDbl(ZenzanKinTotal) + CDbl(ZenzanTaxTotal) / 1000), ""))
+        MclsStr.addCsv(strCsv(10), MclsStr.getCsvNumber(Truncate(ZenzanKinTotal + ZenzanTaxTotal / 1000), ""))
 
         For index = 2 To rowcnt
             ' Each later month is amount (6 rows up) + tax (4 up) + the previous balance (left) +
@@ -933,11 +933,11 @@ RPT_DAT_BRANCH:
 
             '差引残高（当月、当月累計）
             ZenzanKinTotal = kinGaku + taxGaku + tyoseiGaku - nyukinGaku
-            ZenzanTaxTotal = CDbl(kinTotal) + CDbl(taxTotal) + CDbl(chouseiTotal) - CDbl(nyukinTotal)
+            ZenzanTaxTotal = kinTotal + taxTotal + chouseiTotal - nyukinTotal
             range_cnt = range_cnt + 1
             strCsv(range_cnt) = MclsStr.getCsvString("差引残高", "")
 
-            MclsStr.addCsv(strCsv(range_cnt), MclsStr.getCsvNumber(Truncate(CDbl(ZenzanKinTotal) + CDbl(ZenzanTaxTotal) / 1000), ""))
+            MclsStr.addCsv(strCsv(range_cnt), MclsStr.getCsvNumber(Truncate(ZenzanKinTotal + ZenzanTaxTotal / 1000), ""))
 
             For index = 2 To rowcnt
                 MclsStr.addCsv(strCsv(range_cnt), MclsStr.getCsvNumber("=R[-6]C+R[-4]C+RC[-1]+R[-1]C-R[-2]C", ""))
@@ -1311,7 +1311,7 @@ RPT_DAT_BRANCH:
 
             End If
 
-            For index = intTouki To CShort(LINE_CNT_COL)
+            For index = intTouki To LINE_CNT_COL
                 MclsStr.addCsv(strCsv(intLoopCnt), MclsStr.getCsvNumber(MclsDb.getStringValue(MclsRs2, "WEIGHT_SALE" & index), ""))
             Next
             If intTouki <> 1 Then
@@ -1825,11 +1825,11 @@ SELECT_BRANCH:
 
         '差引残高（当月、当月累計）
         ZenzanKinTotal = kinGaku + taxGaku + tyoseiGaku - nyukinGaku
-        ZenzanTaxTotal = CDbl(kinTotal) + CDbl(taxTotal) + CDbl(chouseiTotal) - CDbl(nyukinTotal)
+        ZenzanTaxTotal = kinTotal + taxTotal + chouseiTotal - nyukinTotal
 
         strCsv(10) = MclsStr.getCsvString("差引残高", "")
 
-        MclsStr.addCsv(strCsv(10), MclsStr.getCsvNumber(Truncate(CDbl(ZenzanKinTotal) + CDbl(ZenzanTaxTotal) / 1000), ""))
+        MclsStr.addCsv(strCsv(10), MclsStr.getCsvNumber(Truncate(ZenzanKinTotal + ZenzanTaxTotal / 1000), ""))
 
         For index = 2 To CInt(rowcnt)
             MclsStr.addCsv(strCsv(10), MclsStr.getCsvNumber("=R[-6]C+R[-4]C+RC[-1]+R[-1]C-R[-2]C", ""))
@@ -2128,7 +2128,7 @@ PRINT_LOOP:
 
         '空白行を出力する
 
-        For index = 0 To CInt(rPudtInf.lngMei2StartRow - 77)
+        For index = 0 To rPudtInf.lngMei2StartRow - 77
 
             lrptDatSpace(rPudtInf)
 
@@ -2224,7 +2224,7 @@ KOBETU_LOOP:
             GoTo PRINT_BRANCH
         End If
         '若干余白を設ける
-        For index = 0 To CInt(3)
+        For index = 0 To 3
             lrptDatSpace(rPudtInf)
         Next index
         '納品先データ
@@ -2233,7 +2233,7 @@ KOBETU_LOOP:
             GoTo PRINT_BRANCH
         End If
         '若干余白を設ける
-        For index = 0 To CInt(3)
+        For index = 0 To 3
             lrptDatSpace(rPudtInf)
         Next index
         '納品先データ
@@ -2242,7 +2242,7 @@ KOBETU_LOOP:
             GoTo PRINT_BRANCH
         End If
         '空白行を出力する
-        For index = 0 To CInt(rPudtInf.lngMei2StartRow - 77)
+        For index = 0 To rPudtInf.lngMei2StartRow - 77
 
             lrptDatSpace(rPudtInf)
 
