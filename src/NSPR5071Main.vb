@@ -755,7 +755,7 @@ RPT_DAT_BRANCH:
         Dim taxGaku As Integer
         Dim nyukinGaku As Integer
         Dim tyoseiGaku As Integer
-        Dim range_cnt As Double
+        Dim range_cnt As Integer
 
         Dim nokori As Integer
 
@@ -1149,16 +1149,14 @@ RPT_DAT_BRANCH:
     ''' </summary>
     Private Function lrptDatNormal_header(ByRef rPudtInf As LU_RPTINFO) As Boolean
         Dim index As Integer
-        Dim intTouki As String
+        Dim intTouki As Short
 
-        ' intTouki is a String holding the converted month, and the For loops convert it back to a
-        ' number.
-        intTouki = CShort(rPudtInf.strmonthfr)
+        intTouki = rPudtInf.strmonthfr
 
         'ヘッダー作成
         Dim strCsv(0) As String
         strCsv(0) = MclsStr.getCsvString("月", "")
-        For index = intTouki To 12
+        For index = intTouki To LINE_CNT_COL
             MclsStr.addCsv(strCsv(0), MclsStr.getCsvNumber(index, ""))
         Next
         If intTouki <> 1 Then
