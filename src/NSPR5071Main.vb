@@ -338,7 +338,7 @@ ERR_BRANCH:
         ' This is the last day of strmonthto: one day before the first of the following month.
         ' DateSerial rolls month 13 into January, so 12/2024 gives 2025-01-01 minus one day, which
         ' is 2024-12-31.
-        strParameters = MclsStr.addParam(strParameters, System.DateTime.FromOADate(DateSerial(CInt(rPudtInf.stryearto), CDbl(rPudtInf.strmonthto) + 1, 1).ToOADate - 1))
+        strParameters = MclsStr.addParam(strParameters, DateSerial(CInt(rPudtInf.stryearto), CInt(rPudtInf.strmonthto) + 1, 1).AddDays(-1))
 
         strParameters = MclsStr.addParam(strParameters, rPudtInf.strcdcustomerfr) 'FROM得意先コード
         strParameters = MclsStr.addParam(strParameters, rPudtInf.strcdcustomerto) 'TO得意先コード
